@@ -1,4 +1,4 @@
-Module DocumentExporter
+Public Module DocumentExporter
     ''' <summary>
     ''' Converts one byte from codePage to text. GetEncoding throws if the code page is not
     ''' available on the machine.
