@@ -1,6 +1,5 @@
 Public Class DocumentExporterTests
-    Private Shared Function Glyph(ByVal code As Char, ByVal offset As Integer, ByVal width As Byte, ByVal data As Byte(), Optional ByVal box() As Integer = Nothing, Optional ByVal withEdges As Boolean = False) As FontRecord
-        If box Is Nothing Then box = {0, 0, 0, 0}
+    Private Shared Function Glyph(ByVal code As Char, ByVal offset As Integer, ByVal width As Byte, ByVal data As Byte(), ByVal box() As Integer, ByVal withEdges As Boolean) As FontRecord
         Return New FontRecord With {.c4c0c796b36c4fd28d0253fbdc33e19d2 = AscW(code), .ccf176edcb598b6e323b4aed5a2239d02 = offset,
             .cbd7adcc4f1f98e46e691ddbf690dd9bf = width, .c4b9cbfae0833ab9ec6a6722f3292ca80 = data, .cd606383c5de5c7350b6b06577a86eb95 = withEdges,
             .c65f8c4a38687591168b2bb6c25c4e047 = box(0), .cc7342ffe98103b919b68868b417d103e = box(1),
