@@ -507,7 +507,8 @@ Public Module DocumentExporter
     ''' target's is drawn scaled.
     ''' </summary>
     Sub DrawImageAtPoint(ByRef target As Bitmap, ByRef image As Image, ByVal location As Point)
-        Dim g As Graphics = Graphics.FromImage(target)
-        g.DrawImage(image, location)
+        Using g As Graphics = Graphics.FromImage(target)
+            g.DrawImage(image, location)
+        End Using
     End Sub
 End Module
