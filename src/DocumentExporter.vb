@@ -61,7 +61,6 @@ Public Module DocumentExporter
         Dim uFlag As String = ""
         Dim sUnicode As String = ""
         Dim s16ICode As String = ""
-        Dim bFindSta As Boolean = False
         Dim str As New Text.StringBuilder("")
         Dim s16Data As String = ""
         Dim s16ECode As String = ""
@@ -206,9 +205,7 @@ Public Module DocumentExporter
         Dim uFlag As String = ""
         Dim sUnicode As String = ""
         Dim s16ICode As String = ""
-        Dim bFindSta As Boolean = False
         Dim str As New Text.StringBuilder("")
-        Dim s16Data As String = ""
         Dim s16StartDecl As String
         Dim s16CellAreaSize, s16YCellIgn As UInteger
         Dim ui16Temp() As Byte
@@ -348,9 +345,7 @@ Public Module DocumentExporter
         Dim uFlag As String = ""
         Dim sUnicode As String = ""
         Dim s16ICode As String = ""
-        Dim bFindSta As Boolean = False
         Dim str As New Text.StringBuilder("")
-        Dim s16Data As String = ""
         Dim s16StartDecl As String
         Dim ui16Temp() As Byte
 
