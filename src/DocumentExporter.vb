@@ -15,9 +15,7 @@ Public Module DocumentExporter
     ''' result may not decode back to the same text.
     ''' </summary>
     Public Function EncodeStringToBytes(ByVal text As String, ByVal codePage As Integer) As Byte()
-        Dim result As Byte() = Global.System.Text.Encoding.Convert(Global.System.Text.Encoding.UTF8, Global.System.Text.Encoding.GetEncoding(codePage), Global.System.Text.Encoding.UTF8.GetBytes(text))
-        Return result
-
+        Return Global.System.Text.Encoding.Convert(Global.System.Text.Encoding.UTF8, Global.System.Text.Encoding.GetEncoding(codePage), Global.System.Text.Encoding.UTF8.GetBytes(text))
     End Function
 
     ''' <summary>
@@ -25,7 +23,7 @@ Public Module DocumentExporter
     ''' gives FF.
     ''' </summary>
     Public Function AppendHexByte(ByVal prefix As String, ByVal value As Byte) As String
-        Return (prefix + Convert.ToString(value, 16).PadLeft(2, "0").ToUpper)
+        Return prefix + Convert.ToString(value, 16).PadLeft(2, "0").ToUpper
     End Function
 
     ''' <summary>
@@ -55,7 +53,7 @@ Public Module DocumentExporter
     ''' glyph's data bytes. For example, 'A' to 'C' with three 16-byte glyphs needs 8 + 12 + 48 = 68
     ''' bytes, or writing past the end throws.
     ''' </summary>
-    Public Function BuildFontReport(ByRef buffer() As Byte, ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal glyphs As Global.System.Collections.Generic.List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
+    Public Function BuildFontReport(ByRef buffer() As Byte, ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal glyphs As List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
         Dim b16sp As String = New String(CChar(" "), 4)
         Dim i As Integer
         Dim uFlag As String = ""
@@ -198,7 +196,7 @@ Public Module DocumentExporter
     ''' Produces the same kind of table as BuildFontReport without filling a buffer. The header is
     ''' laid out differently, and a blank glyph cell is inserted before the glyph data.
     ''' </summary>
-    Public Function BuildTextReport(ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal glyphs As Global.System.Collections.Generic.List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
+    Public Function BuildTextReport(ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal glyphs As List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
         Dim b16sp As String = New String(CChar(" "), 4)
         Dim i As Integer
         Dim s16ECode As String
@@ -337,7 +335,7 @@ Public Module DocumentExporter
     ''' The header carries the kind, the range, the glyph count and the height. Then come a one-byte
     ''' index per character, a box and a two-byte value per glyph, and the glyph data.
     ''' </summary>
-    Public Function BuildStyledReport(ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal kind As FrameKind, ByVal glyphs As Global.System.Collections.Generic.List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
+    Public Function BuildStyledReport(ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal kind As FrameKind, ByVal glyphs As List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
         Dim b16sp As String = New String(CChar(" "), 4)
         Dim i As Integer
         Dim s16BPPCS As Byte
@@ -481,20 +479,19 @@ Public Module DocumentExporter
     ''' The result has the size of region and a 1:1 pixel copy, and the caller must dispose it. A
     ''' width or height of zero makes the Bitmap constructor throw.
     ''' </summary>
-    Public Function CloneImageRegion(ByVal source As Global.System.Drawing.Image, ByVal region As Global.System.Drawing.Rectangle) As Bitmap
+    Public Function CloneImageRegion(ByVal source As Image, ByVal region As Rectangle) As Bitmap
         Dim destImage As New Bitmap(region.Width, region.Height) ' Graphics should draw on this
         Dim g As Graphics = Graphics.FromImage(destImage)
         Try
             Dim dstRect As New Drawing.Rectangle(0, 0, region.Width, region.Height)
-            Dim srcRect As Drawing.Rectangle = region
-            g.DrawImage(source, dstRect, srcRect, GraphicsUnit.Pixel)
+            g.DrawImage(source, dstRect, region, GraphicsUnit.Pixel)
         Finally
             If Not (g Is Nothing) Then
                 g.Dispose()
 
             End If
         End Try
-        Return (destImage)
+        Return destImage
     End Function
 
     ''' <summary>
