@@ -54,7 +54,7 @@ Public Module DocumentExporter
     ''' bytes, or writing past the end throws.
     ''' </summary>
     Public Function BuildFontReport(ByRef buffer() As Byte, ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal glyphs As List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
-        Dim b16sp As String = New String(CChar(" "), 4)
+        Dim b16sp As String = New String(" "c, 4)
         Dim i As Integer
         Dim uFlag As String = ""
         Dim sUnicode As String = ""
@@ -197,7 +197,7 @@ Public Module DocumentExporter
     ''' laid out differently, and a blank glyph cell is inserted before the glyph data.
     ''' </summary>
     Public Function BuildTextReport(ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal glyphs As List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
-        Dim b16sp As String = New String(CChar(" "), 4)
+        Dim b16sp As String = New String(" "c, 4)
         Dim i As Integer
         Dim s16ECode As String
         Dim uFlag As String = ""
@@ -336,7 +336,7 @@ Public Module DocumentExporter
     ''' index per character, a box and a two-byte value per glyph, and the glyph data.
     ''' </summary>
     Public Function BuildStyledReport(ByVal outputFormat As String, ByVal font As Drawing.Font, ByVal kind As FrameKind, ByVal glyphs As List(Of FontRecord), ByVal firstChar As UInt16, ByVal lastChar As UInt16, ByVal dataSize As Integer, ByVal minX As UInt16, ByVal minY As UInt16, ByVal maxX As UInt16, ByVal maxY As UInt16) As String
-        Dim b16sp As String = New String(CChar(" "), 4)
+        Dim b16sp As String = New String(" "c, 4)
         Dim i As Integer
         Dim s16BPPCS As Byte
         Dim s16ECode As String
