@@ -253,8 +253,8 @@ Public Module DocumentExporter
                 uFlag = StringTable.cad825150dcd849b5c71fc56c91ff959a(3826)
         End Select
         str.Append(s16StartDecl & StringTable.cad825150dcd849b5c71fc56c91ff959a(4066))
-        str.AppendLine(b16sp & AppendHexByte(sUnicode, 0 And 255) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
-        str.AppendLine(b16sp & AppendHexByte(sUnicode, 0 And 255) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
+        str.AppendLine(b16sp & AppendHexByte(sUnicode, 0 And Byte.MaxValue) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
+        str.AppendLine(b16sp & AppendHexByte(sUnicode, 0 And Byte.MaxValue) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
 
 
         ' This header stores one less than firstChar, unlike the other two builders. A firstChar
@@ -399,7 +399,7 @@ Public Module DocumentExporter
 
         str.Append(s16StartDecl & StringTable.cad825150dcd849b5c71fc56c91ff959a(4066))
 
-        str.AppendLine(b16sp & AppendHexByte(sUnicode, 0 And 255) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
+        str.AppendLine(b16sp & AppendHexByte(sUnicode, 0 And Byte.MaxValue) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
         ' The value is written zero-based, so kinds map to 0 through 3.
         str.AppendLine(b16sp & AppendHexByte(sUnicode, CByte(s16BPPCS - 1)) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
 
@@ -433,7 +433,7 @@ Public Module DocumentExporter
                 ' parameter, so at most 256 glyphs can be addressed.
                 str.Append(AppendHexByte(sUnicode, j) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
             Else
-                str.Append(AppendHexByte(sUnicode, 0 And 255) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
+                str.Append(AppendHexByte(sUnicode, 0 And Byte.MaxValue) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
             End If
         Next
 
