@@ -62,7 +62,7 @@ Public Module DocumentExporter
         Dim str As New Text.StringBuilder("")
         Dim s16Data As String = ""
         Dim s16ECode As String = ""
-        Dim hasPrintedData As Integer = 0
+        Dim bufferIndex As Integer = 0
         ' The width and height are inclusive spans. For example, minX 0 and maxX 7 give a width of
         ' 8.
         Dim s16StartDecl As String = String.Format(StringTable.cad825150dcd849b5c71fc56c91ff959a(1865), Text.RegularExpressions.Regex.Replace(font.Name, StringTable.cad825150dcd849b5c71fc56c91ff959a(1896), StringTable.cad825150dcd849b5c71fc56c91ff959a(1901)),
@@ -122,7 +122,7 @@ Public Module DocumentExporter
         str.AppendLine(b16sp & AppendHexByte(sUnicode, ui16Temp(1)) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
         buffer(6) = ui16Temp(0)
         buffer(7) = ui16Temp(1)
-        hasPrintedData = 8
+        bufferIndex = 8
 
         Dim iNextStart As Integer = 0
         Dim k, j As Integer
@@ -155,8 +155,8 @@ Public Module DocumentExporter
             For i = 0 To 3
                 str.Append(AppendHexByte(sUnicode, ui16Temp(i)) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
                 If Not (buffer Is Nothing) Then
-                    buffer(hasPrintedData) = ui16Temp(i)
-                    hasPrintedData = hasPrintedData + 1
+                    buffer(bufferIndex) = ui16Temp(i)
+                    bufferIndex = bufferIndex + 1
                 End If
             Next
 
@@ -172,8 +172,8 @@ Public Module DocumentExporter
             For i = 0 To glyphs(j).c4b9cbfae0833ab9ec6a6722f3292ca80.Length - 1
                 str.Append(AppendHexByte(sUnicode, glyphs(j).c4b9cbfae0833ab9ec6a6722f3292ca80(i)) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
                 If Not (buffer Is Nothing) Then
-                    buffer(hasPrintedData) = glyphs(j).c4b9cbfae0833ab9ec6a6722f3292ca80(i)
-                    hasPrintedData = hasPrintedData + 1
+                    buffer(bufferIndex) = glyphs(j).c4b9cbfae0833ab9ec6a6722f3292ca80(i)
+                    bufferIndex = bufferIndex + 1
                 End If
             Next
 
