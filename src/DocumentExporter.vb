@@ -205,15 +205,15 @@ Public Module DocumentExporter
         Dim s16ICode As String = ""
         Dim str As New Text.StringBuilder("")
         Dim s16StartDecl As String
-        Dim s16CellAreaSize, s16YCellIgn As UInteger
+        Dim cellWidthBits, cellHeight As UInteger
         Dim ui16Temp() As Byte
 
-        Const DC0_WSIZE As Integer = 8
+        Const BITS_PER_BYTE As Integer = 8
 
         ' The cell width is rounded up to whole bytes and expressed in bits. For example, a width
         ' of 10 gives 2 bytes, which is 16.
-        s16CellAreaSize = CalculateByteCount((maxX - minX) + 1) * DC0_WSIZE
-        s16YCellIgn = (maxY - minY) + 1
+        cellWidthBits = CalculateByteCount((maxX - minX) + 1) * BITS_PER_BYTE
+        cellHeight = (maxY - minY) + 1
 
         Select Case outputFormat
             Case StringTable.cad825150dcd849b5c71fc56c91ff959a(1904)
@@ -271,7 +271,7 @@ Public Module DocumentExporter
         str.AppendLine(b16sp & AppendHexByte(sUnicode, ui16Temp(0)) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
 
         ' CByte throws once the cell size passes 255, which happens for widths above 248.
-        str.AppendLine(b16sp & AppendHexByte(sUnicode, CByte(s16CellAreaSize)) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
+        str.AppendLine(b16sp & AppendHexByte(sUnicode, CByte(cellWidthBits)) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
 
         ' Four zero bytes fill out the header after the height and cell size.
         str.AppendLine(b16sp & AppendHexByte(sUnicode, 0 And Byte.MaxValue) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071) & AppendHexByte(sUnicode, 0 And Byte.MaxValue) _
@@ -309,7 +309,7 @@ Public Module DocumentExporter
         ' Emits one all-zero cell of height times cell bytes. For example, a height of 16 and a
         ' cell of 16 bits gives 32 zero bytes. The division is exact because the cell size is a
         ' multiple of 8.
-        For j = 0 To s16YCellIgn * s16CellAreaSize / 8 - 1
+        For j = 0 To cellHeight * cellWidthBits / BITS_PER_BYTE - 1
             str.Append(AppendHexByte(sUnicode, 0 And Byte.MaxValue) & StringTable.cad825150dcd849b5c71fc56c91ff959a(4071))
         Next
         str.Append(Environment.NewLine)
